@@ -559,3 +559,381 @@ End Class
         Private _AwayTeamLinkID As String
         Private _AwayTeamName As String
 End Class
+
+''' <summary>
+''' One player's season batting figures, held as text in the form they are assigned, like
+''' pitching.
+''' </summary>
+<Serializable()> Public Class seasonbatting
+    Public Property ab() As String
+        Get
+            Return _ab
+        End Get
+        Set(ByVal value As String)
+            _ab = value
+        End Set
+    End Property
+    Public Property runs() As String
+        Get
+            Return _runs
+        End Get
+        Set(ByVal value As String)
+            _runs = value
+        End Set
+    End Property
+    Public Property hits() As String
+        Get
+            Return _hits
+        End Get
+        Set(ByVal value As String)
+            _hits = value
+        End Set
+    End Property
+    Public Property bib() As String
+        Get
+            Return _bib
+        End Get
+        Set(ByVal value As String)
+            _bib = value
+        End Set
+    End Property
+    Public Property trib() As String
+        Get
+            Return _trib
+        End Get
+        Set(ByVal value As String)
+            _trib = value
+        End Set
+    End Property
+    Public Property hr() As String
+        Get
+            Return _hr
+        End Get
+        Set(ByVal value As String)
+            _hr = value
+        End Set
+    End Property
+    Public Property rbi() As String
+        Get
+            Return _rbi
+        End Get
+        Set(ByVal value As String)
+            _rbi = value
+        End Set
+    End Property
+    Public Property bb() As String
+        Get
+            Return _bb
+        End Get
+        Set(ByVal value As String)
+            _bb = value
+        End Set
+    End Property
+    Public Property hp() As String
+        Get
+            Return _hp
+        End Get
+        Set(ByVal value As String)
+            _hp = value
+        End Set
+    End Property
+    Public Property so() As String
+        Get
+            Return _so
+        End Get
+        Set(ByVal value As String)
+            _so = value
+        End Set
+    End Property
+    Public Property sf() As String
+        Get
+            Return _sf
+        End Get
+        Set(ByVal value As String)
+            _sf = value
+        End Set
+    End Property
+    Public Property sb() As String
+        Get
+            Return _sb
+        End Get
+        Set(ByVal value As String)
+            _sb = value
+        End Set
+    End Property
+    Public Property dp() As String
+        Get
+            Return _dp
+        End Get
+        Set(ByVal value As String)
+            _dp = value
+        End Set
+    End Property
+    Public Property obp() As String
+        Get
+            Return _obp
+        End Get
+        Set(ByVal value As String)
+            _obp = value
+        End Set
+    End Property
+    Public Property slg() As String
+        Get
+            Return _slg
+        End Get
+        Set(ByVal value As String)
+            _slg = value
+        End Set
+    End Property
+    Public Property avg() As String
+        Get
+            Return _avg
+        End Get
+        Set(ByVal value As String)
+            _avg = value
+        End Set
+    End Property
+    Private _ab As String
+    Private _runs As String
+    Private _hits As String
+    Private _bib As String
+    Private _trib As String
+    Private _hr As String
+    Private _rbi As String
+    Private _bb As String
+    Private _hp As String
+    Private _so As String
+    Private _sf As String
+    Private _sb As String
+    Private _dp As String
+    Private _obp As String
+    Private _slg As String
+    Private _avg As String
+End Class
+
+''' <summary>
+''' One player's batting figures in the current game, held as text like pitching.
+''' </summary>
+<Serializable()> Public Class gamebatting
+    Public Property ab() As String
+        Get
+            Return _ab
+        End Get
+        Set(ByVal value As String)
+            _ab = value
+        End Set
+    End Property
+    Public Property avg() As String
+        Get
+            Return _avg
+        End Get
+        Set(ByVal value As String)
+            _avg = value
+        End Set
+    End Property
+    Public Property bb() As String
+        Get
+            Return _bb
+        End Get
+        Set(ByVal value As String)
+            _bb = value
+        End Set
+    End Property
+    Public Property hits() As String
+        Get
+            Return _hits
+        End Get
+        Set(ByVal value As String)
+            _hits = value
+        End Set
+    End Property
+    Public Property hr() As String
+        Get
+            Return _hr
+        End Get
+        Set(ByVal value As String)
+            _hr = value
+        End Set
+    End Property
+    Public Property rbi() As String
+        Get
+            Return _rbi
+        End Get
+        Set(ByVal value As String)
+            _rbi = value
+        End Set
+    End Property
+    Public Property runs() As String
+        Get
+            Return _runs
+        End Get
+        Set(ByVal value As String)
+            _runs = value
+        End Set
+    End Property
+    Public Property so() As String
+        Get
+            Return _so
+        End Get
+        Set(ByVal value As String)
+            _so = value
+        End Set
+    End Property
+    Private _ab As String
+    Private _avg As String
+    Private _bb As String
+    Private _hits As String
+    Private _hr As String
+    Private _rbi As String
+    Private _runs As String
+    Private _so As String
+End Class
+
+''' <summary>
+''' One player's pitching figures in the current game, held as text like pitching.
+''' </summary>
+<Serializable()> Public Class gamepitching
+    Public Property bb() As String
+        Get
+            Return _bb
+        End Get
+        Set(ByVal value As String)
+            _bb = value
+        End Set
+    End Property
+    Public Property earnedruns() As String
+        Get
+            Return _earnedruns
+        End Get
+        Set(ByVal value As String)
+            _earnedruns = value
+        End Set
+    End Property
+    Public Property er() As String
+        Get
+            Return _er
+        End Get
+        Set(ByVal value As String)
+            _er = value
+        End Set
+    End Property
+    Public Property era() As String
+        Get
+            Return _era
+        End Get
+        Set(ByVal value As String)
+            _era = value
+        End Set
+    End Property
+    Public Property hits() As String
+        Get
+            Return _hits
+        End Get
+        Set(ByVal value As String)
+            _hits = value
+        End Set
+    End Property
+    Public Property ip() As String
+        Get
+            Return _ip
+        End Get
+        Set(ByVal value As String)
+            _ip = value
+        End Set
+    End Property
+    Public Property runs() As String
+        Get
+            Return _runs
+        End Get
+        Set(ByVal value As String)
+            _runs = value
+        End Set
+    End Property
+    Public Property so() As String
+        Get
+            Return _so
+        End Get
+        Set(ByVal value As String)
+            _so = value
+        End Set
+    End Property
+    Private _bb As String
+    Private _earnedruns As String
+    Private _er As String
+    Private _era As String
+    Private _hits As String
+    Private _ip As String
+    Private _runs As String
+    Private _so As String
+End Class
+
+''' <summary>
+''' The one game being followed: its IDs and both teams. The teams are created with the game, so
+''' they are never Nothing on a new instance. ExportGameXML writes the whole object with
+''' XmlSerializer.
+''' </summary>
+<Serializable()> Public Class game
+    ''' <summary>
+    ''' The home team, with its roster, batting order and game totals
+    ''' </summary>
+    Public hometeam As New team
+
+    ''' <summary>
+    ''' The away team, with its roster, batting order and game totals
+    ''' </summary>
+    Public awayteam As New team
+
+    Public Property gameID() As String
+        Get
+            Return _gameID
+        End Get
+        Set(ByVal value As String)
+            _gameID = value
+        End Set
+    End Property
+    Public Property leagueID() As String
+        Get
+            Return _leagueID
+        End Get
+        Set(ByVal value As String)
+            _leagueID = value
+        End Set
+    End Property
+    Public Property seasonID() As String
+        Get
+            Return _seasonID
+        End Get
+        Set(ByVal value As String)
+            _seasonID = value
+        End Set
+    End Property
+    Private _gameID As String
+    Private _leagueID As String
+    Private _seasonID As String
+End Class
+
+''' <summary>
+''' The permanent log: every line that AddLogMessage shows is appended to the file at LogLoc.
+''' </summary>
+<Serializable()> Public Class clsLog
+    ''' <summary>
+    ''' The full path of the log file. Its folder must exist before the first line is added.
+    ''' </summary>
+    Public Property LogLoc() As String
+        Get
+            Return _LogLoc
+        End Get
+        Set(ByVal value As String)
+            _LogLoc = value
+        End Set
+    End Property
+    Private _LogLoc As String
+
+    ''' <summary>
+    ''' Appends one finished line to the log file. The line already carries its [NOTE ] or [ERROR]
+    ''' mark, so IsError adds nothing to it.
+    ''' </summary>
+    Public Sub AddMSG(sMSG As String, IsError As Boolean)
+        File.AppendAllText(LogLoc, sMSG & Environment.NewLine)
+    End Sub
+End Class
