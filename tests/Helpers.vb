@@ -1,0 +1,106 @@
+Imports System.Threading
+Imports System.Xml.Serialization
+
+' The program's files share one folder, so no two tests may run at once.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Shared steps of the tests: each test body runs on its own STA thread, as the forms need, in an
+''' emptied program folder.
+''' </summary>
+Public Module Helpers
+    ''' <summary>
+    ''' The folder frmMain_Load builds from LocalApplicationData (HOME is a temporary folder).
+    ''' </summary>
+    Public ReadOnly sAppFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "ObraVia", "PointStreakAPI")
+
+    ''' <summary>
+    ''' Empties the program folder, then runs the body on a new STA thread and passes on its
+    ''' failure.
+    ''' </summary>
+    Public Sub RunOnUI(body As Action)
+        If Directory.Exists(sAppFolder) Then Directory.Delete(sAppFolder, True)
+        Dim exFailure As Exception = Nothing
+        Dim tUI As New Thread(Sub()
+                                  Try
+                                      body()
+                                  Catch ex As Exception
+                                      exFailure = ex
+                                  End Try
+                              End Sub)
+        tUI.SetApartmentState(ApartmentState.STA)
+        tUI.Start()
+        tUI.Join()
+        If exFailure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(exFailure).Throw()
+    End Sub
+
+    ''' <summary>
+    ''' Opens the main window as the program does: New, then Show, which runs frmMain_Load.
+    ''' </summary>
+    Public Function OpenMain() As frmMain
+        Dim fMain As New frmMain
+        fMain.Show()
+        Application.DoEvents()
+        Return fMain
+    End Function
+
+    ''' <summary>
+    ''' Lets the message loop run, timers included, until bDone gives True or iSeconds pass.
+    ''' </summary>
+    Public Function PumpUntil(bDone As Func(Of Boolean), Optional iSeconds As Integer = 20) As Boolean
+        Dim dEnd As DateTime = Now.AddSeconds(iSeconds)
+        Do Until bDone()
+            If Now > dEnd Then Return False
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Presses the button with this text on whichever dialog opens next, as a user would. The
+    ''' returned timer stops once it has answered, and its Tag then holds that dialog's title.
+    ''' </summary>
+    Public Function AnswerNextDialog(sButton As String) As System.Windows.Forms.Timer
+        Dim tmrAnswer As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler tmrAnswer.Tick, Sub()
+                                       Dim bAnswer As Button = Nothing
+                                       For Each fOpen As Form In Application.OpenForms
+                                           For Each cControl As Control In fOpen.Controls
+                                               If TypeOf cControl Is Button AndAlso cControl.Text = sButton AndAlso fOpen.Modal Then
+                                                   bAnswer = cControl
+                                                   tmrAnswer.Tag = fOpen.Text
+                                               End If
+                                           Next
+                                       Next
+                                       If bAnswer IsNot Nothing Then
+                                           tmrAnswer.Stop()
+                                           bAnswer.PerformClick()
+                                       End If
+                                   End Sub
+        tmrAnswer.Start()
+        Return tmrAnswer
+    End Function
+
+    ''' <summary>
+    ''' Writes a settings file as Start/Stop would save it.
+    ''' </summary>
+    Public Sub SaveSettings(sKey As String, sLeague As String, sSeason As String, sGame As String, sHome As String, sAway As String)
+        Directory.CreateDirectory(sAppFolder)
+        Dim mySettings As New clsSettings With {.apikey = sKey, .leagueID = sLeague, .seasonID = sSeason, .gameID = sGame, .HomeTeamLinkID = sHome, .AwayTeamLinkID = sAway}
+        Using sw As New StreamWriter(Path.Combine(sAppFolder, "PointStreakSettings.xml"))
+            Dim xs As New XmlSerializer(GetType(clsSettings))
+            xs.Serialize(sw, mySettings)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Reads back the settings file the program wrote.
+    ''' </summary>
+    Public Function ReadSettings() As clsSettings
+        Using sr As New StreamReader(Path.Combine(sAppFolder, "PointStreakSettings.xml"))
+            Dim xs As New XmlSerializer(GetType(clsSettings))
+            Return CType(xs.Deserialize(sr), clsSettings)
+        End Using
+    End Function
+End Module
