@@ -82,6 +82,8 @@ Public Class FindGameIds
     ''' </summary>
     Private Function RequestList(sURL As String, sPath As String) As JArray
         Dim jList As JArray = Nothing
+        ' POINTSTREAK_API_URL, when set, takes the place of the API's address, as in frmMain.
+        If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("POINTSTREAK_API_URL")) Then sURL = sURL.Replace("https://api.pointstreak.com", Environment.GetEnvironmentVariable("POINTSTREAK_API_URL").TrimEnd("/"c))
         Try
             Dim wc As New WebClient
             wc.Encoding = System.Text.Encoding.UTF8

@@ -204,6 +204,8 @@ Public Class frmMain
         System.Net.ServicePointManager.SecurityProtocol = CType(3072, System.Net.SecurityProtocolType)
 
         'Set request
+        ' POINTSTREAK_API_URL, when set, takes the place of the API's address.
+        If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("POINTSTREAK_API_URL")) Then sURL = sURL.Replace("https://api.pointstreak.com", Environment.GetEnvironmentVariable("POINTSTREAK_API_URL").TrimEnd("/"c))
         objWReq = CType(WebRequest.Create(sURL), HttpWebRequest)
         objWReq.Method = "GET"
         ' A key typed into txtAPIKey is sent only after SaveToSettings has copied it into

@@ -104,3 +104,45 @@ Public Module Helpers
         End Using
     End Function
 End Module
+
+''' <summary>
+''' The stand-in API, started once for a test class on a free loopback port, with the program
+''' pointed at it through POINTSTREAK_API_URL. It serves a copy of its data file that tests edit.
+''' </summary>
+Public Class ApiFixture
+    Implements IDisposable
+    Public ReadOnly sDataPath As String = Path.GetTempFileName()
+    Private ReadOnly api As PointStreakApi
+
+    Public Sub New()
+        ResetData()
+        Dim tcpFree As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        tcpFree.Start()
+        Dim iPort As Integer = CType(tcpFree.LocalEndpoint, IPEndPoint).Port
+        tcpFree.Stop()
+        api = New PointStreakApi(iPort, "test-key", sDataPath)
+        api.Start()
+        Environment.SetEnvironmentVariable("POINTSTREAK_API_URL", "http://127.0.0.1:" & iPort.ToString)
+    End Sub
+
+    ''' <summary>
+    ''' Puts the stand-in's own data back, undoing a test's edits.
+    ''' </summary>
+    Public Sub ResetData()
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data.json"), sDataPath, True)
+    End Sub
+
+    ''' <summary>
+    ''' Edits the data file as a user would; the next request reads the edit.
+    ''' </summary>
+    Public Sub EditData(sOld As String, sNew As String)
+        Dim sData As String = File.ReadAllText(sDataPath)
+        Assert.Contains(sOld, sData)
+        File.WriteAllText(sDataPath, sData.Replace(sOld, sNew))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        api.Stop()
+        Environment.SetEnvironmentVariable("POINTSTREAK_API_URL", Nothing)
+    End Sub
+End Class
