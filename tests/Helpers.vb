@@ -15,10 +15,18 @@ Public Module Helpers
     Public ReadOnly sAppFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "ObraVia", "PointStreakAPI")
 
     ''' <summary>
+    ''' On a busy machine Mono's WinForms was seen to fail its first XOpenDisplay ("Could not open
+    ''' display") unless the process had opened the display once already, so the tests do that.
+    ''' </summary>
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (pDisplayName As IntPtr) As IntPtr
+    Private pDisplay As IntPtr = IntPtr.Zero
+
+    ''' <summary>
     ''' Empties the program folder, then runs the body on a new STA thread and passes on its
     ''' failure.
     ''' </summary>
     Public Sub RunOnUI(body As Action)
+        If pDisplay = IntPtr.Zero Then pDisplay = XOpenDisplay(IntPtr.Zero)
         If Directory.Exists(sAppFolder) Then Directory.Delete(sAppFolder, True)
         Dim exFailure As Exception = Nothing
         Dim tUI As New Thread(Sub()

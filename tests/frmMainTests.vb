@@ -14,13 +14,10 @@ Public Class frmMainTests
                     ' Faster ticks, same count: the title must pass "Starts in [5] Seconds" first.
                     fMain.tmrAutoStart.Interval = 20
                     Dim lTitles As New List(Of String)
-                    Assert.True(PumpUntil(Function()
-                                              If Not lTitles.Contains(fMain.Text) Then lTitles.Add(fMain.Text)
-                                              Return fMain.tmrFetch.Enabled
-                                          End Function))
+                    AddHandler fMain.TextChanged, Sub() lTitles.Add(fMain.Text)
+                    Assert.True(PumpUntil(Function() fMain.tmrFetch.Enabled))
                     fMain.tmrFetch.Enabled = False
-                    Assert.Equal({"PointStreak Fetch", "Starts in [5] Seconds", "Starts in [4] Seconds", "Starts in [3] Seconds", "Starts in [2] Seconds", "Starts in [1] Seconds"}, lTitles)
-                    Assert.Equal("PointStreak Fetch", fMain.Text)
+                    Assert.Equal({"Starts in [5] Seconds", "Starts in [4] Seconds", "Starts in [3] Seconds", "Starts in [2] Seconds", "Starts in [1] Seconds", "PointStreak Fetch"}, lTitles)
                     fMain.Dispose()
                 End Sub)
     End Sub
