@@ -1,5 +1,3 @@
-Imports System.Xml.Linq
-
 ''' <summary>
 ''' The live fetch and the Find Game IDs dialog, against the stand-in API.
 ''' </summary>

@@ -1,6 +1,3 @@
-Imports System.Threading
-Imports System.Xml.Serialization
-
 ' The program's files share one folder, so no two tests may run at once.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

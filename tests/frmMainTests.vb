@@ -1,5 +1,3 @@
-Imports System.Xml.Linq
-
 ''' <summary>
 ''' The main window's jobs, driven through its own controls as a user would.
 ''' </summary>
