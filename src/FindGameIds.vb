@@ -25,7 +25,6 @@ Public Class FindGameIds
     Private Sub btnSeasons_Click(sender As Object, e As EventArgs) Handles btnSeasons.Click
         lstGames.Items.Clear()
         lstSeasons.Items.Clear()
-        jGames = Nothing
         lblMessage.Text = String.Empty
         If String.IsNullOrEmpty(txtLeagueID.Text.Trim) Then
             lblMessage.Text = "Enter a League ID"

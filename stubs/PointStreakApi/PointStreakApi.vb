@@ -86,7 +86,7 @@ Public Class PointStreakApi
     ''' $.league.player: the team's players with their roster fields.
     ''' </summary>
     Private Function Roster(jData As JObject, sTeam As String, sSeason As String) As JObject
-        If Not jData("teams").Any(Function(j) j("teamlinkid").ToString = sTeam AndAlso j("seasonid").ToString = sSeason) Then Return Nothing
+        If Not TeamInSeason(jData, sTeam, sSeason) Then Return Nothing
         Dim jPlayers As New JArray
         For Each jPlayer As JObject In jData("players").Where(Function(j) j("teamlinkid").ToString = sTeam)
             Dim jEntry As JObject = jPlayer.DeepClone()
@@ -103,7 +103,7 @@ Public Class PointStreakApi
     ''' team's players that has one.
     ''' </summary>
     Private Function Stats(jData As JObject, sTeam As String, sSeason As String) As JObject
-        If Roster(jData, sTeam, sSeason) Is Nothing Then Return Nothing
+        If Not TeamInSeason(jData, sTeam, sSeason) Then Return Nothing
         Dim jStats As New JObject
         For Each sLine As String In {"pitching", "batting"}
             Dim jPlayers As New JArray
@@ -171,6 +171,13 @@ Public Class PointStreakApi
             jGames.Add(jEntry)
         Next
         Return Nest("schedule", "game", jGames)
+    End Function
+
+    ''' <summary>
+    ''' True when the data holds the team in that season.
+    ''' </summary>
+    Private Function TeamInSeason(jData As JObject, sTeam As String, sSeason As String) As Boolean
+        Return jData("teams").Any(Function(j) j("teamlinkid").ToString = sTeam AndAlso j("seasonid").ToString = sSeason)
     End Function
 
     ''' <summary>
