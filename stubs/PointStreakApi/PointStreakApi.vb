@@ -119,7 +119,8 @@ Public Class PointStreakApi
 
     ''' <summary>
     ''' $.boxscore of one game. A side's score and runs are the sum of its players' game runs, its
-    ''' hits the sum of their game hits; its errors stand on the game record.
+    ''' hits the sum of their game hits; its errors stand on the game record. A side with no batting
+    ''' lines yet, as before the game starts, has its lineup alone: no score, innings or game lines.
     ''' </summary>
     Private Function Boxscore(jData As JObject, sGame As String) As JObject
         Dim jGame As JObject = jData("games").FirstOrDefault(Function(j) j("gameid").ToString = sGame)
@@ -131,11 +132,12 @@ Public Class PointStreakApi
         Dim jPitching As New JObject
         For Each sSide As String In {"home", "away"}
             Dim jSide As JObject = jGame(sSide)
+            jLineup(sSide) = New JObject(New JProperty("order", New JArray(jSide("lineup").Select(Function(j) New JObject(New JProperty("player", j))))))
+            If jSide("batting") Is Nothing Then Continue For
             Dim iRuns As Integer = jSide("batting").Sum(Function(j) CInt(j("runs").ToString))
             Dim iHits As Integer = jSide("batting").Sum(Function(j) CInt(j("hits").ToString))
             jScore(sSide & "score") = iRuns.ToString
             jInnings(sSide) = New JObject(New JProperty("runs", iRuns.ToString), New JProperty("hits", iHits.ToString), New JProperty("errors", jSide("errors")))
-            jLineup(sSide) = New JObject(New JProperty("order", New JArray(jSide("lineup").Select(Function(j) New JObject(New JProperty("player", j))))))
             jBatting(sSide) = New JObject(New JProperty("player", jSide("batting")))
             jPitching(sSide) = New JObject(New JProperty("player", jSide("pitching")))
         Next
