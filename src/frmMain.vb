@@ -31,6 +31,11 @@ Public Class frmMain
     ''' once per launch.
     ''' </summary>
     Dim iAutoStartCountDown = 15
+    ''' <summary>
+    ''' True while tmrFetch_Tick runs its requests with the timer stopped. A Start/Stop press in
+    ''' that time clears it, so the tick does not start the timer again.
+    ''' </summary>
+    Dim bFetching As Boolean = False
 
     Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         'Set Paths
@@ -120,21 +125,25 @@ Public Class frmMain
         If bError = False AndAlso xs IsNot Nothing Then
             Dim settings As New XmlWriterSettings
             settings.Indent = True
-            ' XmlWriter.Create replaces any existing file. It sits outside the Try, so a failure
-            ' to open the file, such as one held open by another program, is not caught here and
-            ' reaches the caller.
-            Using sw As XmlWriter = XmlWriter.Create(xmlPath, settings)
-                ' Write the Xml into a formatted file.
-                Try
-                    xs.Serialize(sw, cls)
-                    sw.Flush()
-                    sw.Close()
-                    bComplete = True
-                Catch ex As Exception
-                    AddLogMessage("Serializing Failed", True)
-                    If ex.Message IsNot Nothing Then AddLogMessage(ex.Message, True)
-                End Try
-            End Using
+            ' XmlWriter.Create replaces any existing file. A failure to open the file, such as one
+            ' held open by another program, is logged by the outer Try and gives False.
+            Try
+                Using sw As XmlWriter = XmlWriter.Create(xmlPath, settings)
+                    ' Write the Xml into a formatted file.
+                    Try
+                        xs.Serialize(sw, cls)
+                        sw.Flush()
+                        sw.Close()
+                        bComplete = True
+                    Catch ex As Exception
+                        AddLogMessage("Serializing Failed", True)
+                        If ex.Message IsNot Nothing Then AddLogMessage(ex.Message, True)
+                    End Try
+                End Using
+            Catch ex As Exception
+                AddLogMessage("Serializing Failed", True)
+                If ex.Message IsNot Nothing Then AddLogMessage(ex.Message, True)
+            End Try
         End If
         If bComplete Then AddLogMessage("Save Success", False)
         Return bComplete
@@ -147,7 +156,7 @@ Public Class frmMain
     ''' </summary>
     Public Function ReadGlobProgramSettings() As Boolean
         Dim ts As New clsSettings
-        Dim strRead As StreamReader
+        Dim strRead As StreamReader = Nothing
         Dim bFailure As Boolean = False
         'Does the file exist?
         If File.Exists(sSettingPath) Then
@@ -162,6 +171,8 @@ Public Class frmMain
                 strRead.Close()
                 strRead.Dispose()
             Catch ex As Exception
+                ' Closed here too, so the file is free for the next settings save.
+                If strRead IsNot Nothing Then strRead.Close()
                 If ex.Message IsNot Nothing Then
                     AddLogMessage("Error Deserializing Settings: " + ex.Message.ToString, True)
                 Else
@@ -193,7 +204,7 @@ Public Class frmMain
         Dim objStream As Stream
         Dim objReply As StreamReader
         Dim objWReq As HttpWebRequest
-        Dim objWResp As HttpWebResponse
+        Dim objWResp As HttpWebResponse = Nothing
         Dim strResponse As String
         Dim bComplete As Boolean = False
         AddLogMessage("Sending HTTP request..", False)
@@ -233,6 +244,10 @@ Public Class frmMain
             objWReq = Nothing
             Return bComplete
         Catch ex As Exception
+            ' An error status comes with its response in the WebException. Closing it, or a
+            ' response whose body failed to read, frees the connection for later requests.
+            If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
+            If objWResp IsNot Nothing Then objWResp.Close()
             AddLogMessage("Error sending web request..", True)
             If ex.Message IsNot Nothing Then AddLogMessage(ex.Message, True)
             Return False
@@ -253,6 +268,7 @@ Public Class frmMain
         tmrFetch.Stop()
         'Only make requests if we have API Key, Game and League ID
         If Not String.IsNullOrEmpty(mySettings.apikey) And Not String.IsNullOrEmpty(mySettings.gameID) And Not String.IsNullOrEmpty(mySettings.leagueID) And Not String.IsNullOrEmpty(mySettings.seasonID) Then
+            bFetching = True
             Dim iCurrentSecond As Integer = Now.TimeOfDay.Seconds
             'First request, so fire it off
             If iLastUpdateSecond = -1 Then
@@ -300,10 +316,11 @@ Public Class frmMain
                     iLastUpdateSecond = iCurrentSecond
                 End If
             End If
-            ' Restarted only inside the settings check. When any of the four settings is empty the
-            ' timer stays stopped, and fetching ends until Start/Stop, New Game or the auto-start
-            ' enables it again.
-            tmrFetch.Start()
+            ' Restarted only inside the settings check, and not after a Stop pressed during the
+            ' run. When any of the four settings is empty the timer stays stopped, and fetching
+            ' ends until Start/Stop, New Game or the auto-start enables it again.
+            If bFetching Then tmrFetch.Start()
+            bFetching = False
         End If
     End Sub
 
@@ -1054,8 +1071,8 @@ Public Class frmMain
         sURL = sURL.Replace("[GAMEID]", _game.gameID)
         If SendHTTPWebRequest(sURL, sJSON) Then
             If Not String.IsNullOrEmpty(sJSON) Then
-                ' Each step parses the text itself. The steps after ProcessScoreBoxscore catch
-                ' their own errors, so one failing does not stop the next.
+                ' Each step parses the text itself and catches its own errors, so one failing does
+                ' not stop the next.
                 ProcessScoreBoxscore(sJSON)
                 ProcessHomeBoxscoreBatOrder(sJSON)
                 ProcessAwayBoxscoreBatOrder(sJSON)
@@ -1089,18 +1106,21 @@ Public Class frmMain
         Else
             Dim charsToTrim() As Char = {"{", "}"}
 
-            ' None of these eight reads is inside a Try, so every path must be present. A missing
-            ' one makes ToString raise out through RequestBoxScore before any later step runs or
-            ' the export flag is set.
-            _game.hometeam.score = jJOBJ.SelectToken("$.boxscore.score.homescore").ToString.Trim(charsToTrim)
-            _game.hometeam.runs = jJOBJ.SelectToken("$.boxscore.scoresbyinning.home.runs").ToString.Trim(charsToTrim)
-            _game.hometeam.hits = jJOBJ.SelectToken("$.boxscore.scoresbyinning.home.hits").ToString.Trim(charsToTrim)
-            _game.hometeam.errors = jJOBJ.SelectToken("$.boxscore.scoresbyinning.home.errors").ToString.Trim(charsToTrim)
+            ' A missing path, as before the game starts, makes ToString raise. The Catch logs it and
+            ' keeps the reads made before it, and the later steps still run.
+            Try
+                _game.hometeam.score = jJOBJ.SelectToken("$.boxscore.score.homescore").ToString.Trim(charsToTrim)
+                _game.hometeam.runs = jJOBJ.SelectToken("$.boxscore.scoresbyinning.home.runs").ToString.Trim(charsToTrim)
+                _game.hometeam.hits = jJOBJ.SelectToken("$.boxscore.scoresbyinning.home.hits").ToString.Trim(charsToTrim)
+                _game.hometeam.errors = jJOBJ.SelectToken("$.boxscore.scoresbyinning.home.errors").ToString.Trim(charsToTrim)
 
-            _game.awayteam.score = jJOBJ.SelectToken("$.boxscore.score.awayscore").ToString.Trim(charsToTrim)
-            _game.awayteam.runs = jJOBJ.SelectToken("$.boxscore.scoresbyinning.away.runs").ToString.Trim(charsToTrim)
-            _game.awayteam.hits = jJOBJ.SelectToken("$.boxscore.scoresbyinning.away.hits").ToString.Trim(charsToTrim)
-            _game.awayteam.errors = jJOBJ.SelectToken("$.boxscore.scoresbyinning.away.errors").ToString.Trim(charsToTrim)
+                _game.awayteam.score = jJOBJ.SelectToken("$.boxscore.score.awayscore").ToString.Trim(charsToTrim)
+                _game.awayteam.runs = jJOBJ.SelectToken("$.boxscore.scoresbyinning.away.runs").ToString.Trim(charsToTrim)
+                _game.awayteam.hits = jJOBJ.SelectToken("$.boxscore.scoresbyinning.away.hits").ToString.Trim(charsToTrim)
+                _game.awayteam.errors = jJOBJ.SelectToken("$.boxscore.scoresbyinning.away.errors").ToString.Trim(charsToTrim)
+            Catch ex As Exception
+                If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then AddLogMessage(ex.Message.ToString, True)
+            End Try
 
             Application.DoEvents()
         End If
@@ -1642,7 +1662,12 @@ Public Class frmMain
         ' Toggling leaves iLastUpdateSecond alone, so a restart resumes the schedule rather than
         ' doing an immediate full fetch. If the tick handler stopped itself over empty settings,
         ' this press turns it on again.
-        tmrFetch.Enabled = Not tmrFetch.Enabled
+        ' A press during a tick's requests, while the timer is stopped for them, is a Stop.
+        If bFetching Then
+            bFetching = False
+        Else
+            tmrFetch.Enabled = Not tmrFetch.Enabled
+        End If
         ' Pressing during the countdown cancels the auto-start, so the countdown cannot turn
         ' fetching on again after a Stop.
         If tmrAutoStart.Enabled Then tmrAutoStart.Enabled = False

@@ -46,6 +46,23 @@ Public Class FetchTests
                 End Sub)
     End Sub
 
+    <Fact()> Public Sub BoxScoreBeforeTheGameStartsLogsTheMissingScoreExportsAndKeepsFetching()
+        RunOnUI(Sub()
+                    SaveSettings("test-key", "77", "2026", "3001", "501", "502")
+                    api.EditData("""batting"": [", """battingLater"": [")
+                    Dim fMain As frmMain = OpenMain()
+                    fMain.btnStartStop.PerformClick()
+                    Assert.True(PumpUntil(Function() File.Exists(Path.Combine(sAppFolder, "PS_BSE_Export.xml"))))
+                    Assert.True(fMain.tmrFetch.Enabled)
+                    fMain.btnStartStop.PerformClick()
+                    Assert.True(LogHasError(fMain))
+                    Dim xHome As XElement = XDocument.Load(Path.Combine(sAppFolder, "PS_BSE_Export.xml")).Root.Element("hometeam")
+                    Assert.Null(xHome.Element("score"))
+                    Assert.Equal("1", xHome.Element("players").Elements.Single(Function(x) x.Element("playerid").Value = "13").Element("batorder").Value)
+                    fMain.Dispose()
+                End Sub)
+    End Sub
+
     <Fact()> Public Sub RosterFetchesMatchOnPlayerIdAndAddNoDuplicate()
         RunOnUI(Sub()
                     SaveSettings("test-key", "77", "2026", "3001", "501", "502")

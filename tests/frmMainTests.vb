@@ -101,6 +101,14 @@ Public Class frmMainTests
                     Assert.Equal("2.45", xPlayer.Element("seasonpitching").Element("era").Value)
                     Assert.Equal("2", xPlayer.Element("gamebatting").Element("hits").Value)
                     Assert.Equal("6.0", xPlayer.Element("gamepitching").Element("ip").Value)
+                    ' Held open by another reader: the export logs the failure, and the next one writes.
+                    fMain._game.gameID = "3002"
+                    Using fsReader As New FileStream(Path.Combine(sAppFolder, "PS_BSE_Export.xml"), FileMode.Open, FileAccess.Read, FileShare.Read)
+                        fMain.TEST_Export.PerformClick()
+                    End Using
+                    Assert.EndsWith("[ERROR] Serializing Failed", fMain.lstLog.Items(fMain.lstLog.Items.Count - 2).ToString)
+                    fMain.TEST_Export.PerformClick()
+                    Assert.Equal("3002", XDocument.Load(Path.Combine(sAppFolder, "PS_BSE_Export.xml")).Root.Element("gameID").Value)
                     fMain.Dispose()
                 End Sub)
     End Sub
