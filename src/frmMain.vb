@@ -1714,9 +1714,10 @@ Public Class frmMain
 
     Private Sub btnFindGameID_Click(sender As Object, e As EventArgs) Handles btnFindGameID.Click
         ' Both timers stop first so no fetch runs while the game is being cleared and chosen
-        ' again.
+        ' again, and a tick pressed through does not start tmrFetch after it.
         tmrAutoStart.Enabled = False
         tmrFetch.Enabled = False
+        bFetching = False
         AddLogMessage(" ", False)
         AddLogMessage("Clear Values..", False)
         ' A new game drops every merged player. Resetting iLastUpdateSecond below makes the next
