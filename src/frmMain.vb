@@ -125,20 +125,15 @@ Public Class frmMain
         If bError = False AndAlso xs IsNot Nothing Then
             Dim settings As New XmlWriterSettings
             settings.Indent = True
-            ' XmlWriter.Create replaces any existing file. A failure to open the file, such as one
-            ' held open by another program, is logged by the outer Try and gives False.
+            ' XmlWriter.Create replaces any existing file. It sits inside the Try, so a failure to
+            ' open the file, such as one held open by another program, is logged and gives False.
             Try
                 Using sw As XmlWriter = XmlWriter.Create(xmlPath, settings)
                     ' Write the Xml into a formatted file.
-                    Try
-                        xs.Serialize(sw, cls)
-                        sw.Flush()
-                        sw.Close()
-                        bComplete = True
-                    Catch ex As Exception
-                        AddLogMessage("Serializing Failed", True)
-                        If ex.Message IsNot Nothing Then AddLogMessage(ex.Message, True)
-                    End Try
+                    xs.Serialize(sw, cls)
+                    sw.Flush()
+                    sw.Close()
+                    bComplete = True
                 End Using
             Catch ex As Exception
                 AddLogMessage("Serializing Failed", True)
