@@ -207,7 +207,7 @@ Public Class frmMain
         Application.DoEvents()
 
         '###############  ADDED FOR TLS 1.2  #############
-        System.Net.ServicePointManager.SecurityProtocol = CType(3072, System.Net.SecurityProtocolType)
+        System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
 
         'Set request
         ' POINTSTREAK_API_URL, when set, takes the place of the API's address.
