@@ -465,7 +465,7 @@ Public Class frmMain
         End If
     End Sub
 
-    Private Sub TEST_VRoster_Click_1(sender As Object, e As EventArgs) Handles TEST_VRoster.Click
+    Private Sub TEST_VRoster_Click(sender As Object, e As EventArgs) Handles TEST_VRoster.Click
         RequestAwayTeamRoster()
     End Sub
     ''' <summary>
@@ -588,7 +588,7 @@ Public Class frmMain
         End If
     End Sub
 
-    Private Sub TEST_HRoster_Click(sender As Object, e As EventArgs) Handles TEST_HRosterStats.Click
+    Private Sub TEST_HRosterStats_Click(sender As Object, e As EventArgs) Handles TEST_HRosterStats.Click
         RequestHomeTeamRosterAndStats()
     End Sub
     ''' <summary>
@@ -818,7 +818,7 @@ Public Class frmMain
         End If
     End Sub
 
-    Private Sub TEST_VRoster_Click(sender As Object, e As EventArgs) Handles TEST_VRosterStats.Click
+    Private Sub TEST_VRosterStats_Click(sender As Object, e As EventArgs) Handles TEST_VRosterStats.Click
         RequestAwayTeamRosterAndStats()
     End Sub
     ''' <summary>
@@ -1050,8 +1050,8 @@ Public Class frmMain
     Private Sub TEST_BoxScore_Click(sender As Object, e As EventArgs) Handles TEST_BoxScore.Click
         ' The export flag is ignored here, so this button merges the box score without writing the
         ' export file.
-        Dim x As Boolean
-        RequestBoxScore(x)
+        Dim bExportNeeded As Boolean
+        RequestBoxScore(bExportNeeded)
     End Sub
     ''' <summary>
     ''' bExportNeeded is only ever set to True here, so callers must pass False. It is set whenever
