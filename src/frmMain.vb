@@ -169,7 +169,7 @@ Public Class frmMain
                 ' Closed here too, so the file is free for the next settings save.
                 If strRead IsNot Nothing Then strRead.Close()
                 If ex.Message IsNot Nothing Then
-                    AddLogMessage("Error Deserializing Settings: " + ex.Message.ToString, True)
+                    AddLogMessage("Error Deserializing Settings: " + ex.Message, True)
                 Else
                     AddLogMessage("Error Deserializing Settings: ", True)
                 End If
@@ -384,8 +384,7 @@ Public Class frmMain
         If jPlayers IsNot Nothing AndAlso jPlayers.Count > 0 Then
             For i As Integer = 0 To jPlayers.Count - 1
                 Try
-                    Dim token As JObject = Nothing
-                    token = JObject.Parse(jPlayers(i).ToString)
+                    Dim token As JObject = JObject.Parse(jPlayers(i).ToString)
                     ' ToString on a string value gives its text without quotes. An empty object {}
                     ' gives "{}", which this trim turns into an empty string. From a non-empty
                     ' object only the outer braces are removed.
@@ -1090,7 +1089,7 @@ Public Class frmMain
             jJOBJ = JObject.Parse(sJSON)
         Catch ex As Exception
             If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then
-                sError = ex.Message.ToString
+                sError = ex.Message
             End If
             bError = True
         End Try
@@ -1114,7 +1113,7 @@ Public Class frmMain
                 _game.awayteam.hits = jJOBJ.SelectToken("$.boxscore.scoresbyinning.away.hits").ToString.Trim(charsToTrim)
                 _game.awayteam.errors = jJOBJ.SelectToken("$.boxscore.scoresbyinning.away.errors").ToString.Trim(charsToTrim)
             Catch ex As Exception
-                If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then AddLogMessage(ex.Message.ToString, True)
+                If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then AddLogMessage(ex.Message, True)
             End Try
 
             Application.DoEvents()
@@ -1134,7 +1133,7 @@ Public Class frmMain
             jJOBJ = JObject.Parse(sJSON)
         Catch ex As Exception
             If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then
-                sError = ex.Message.ToString
+                sError = ex.Message
             End If
             bError = True
         End Try
@@ -1171,7 +1170,7 @@ Public Class frmMain
 
                         ' A bad entry is logged and skipped and the loop goes on, unlike the
                         ' roster loops, which stop at the first bad entry.
-                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message.ToString
+                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message
                         If Not String.IsNullOrEmpty(sError) Then
                             AddLogMessage(sError, True)
                             sError = String.Empty
@@ -1195,7 +1194,7 @@ Public Class frmMain
             jJOBJ = JObject.Parse(sJSON)
         Catch ex As Exception
             If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then
-                sError = ex.Message.ToString
+                sError = ex.Message
             End If
             bError = True
         End Try
@@ -1229,7 +1228,7 @@ Public Class frmMain
                         End If
                     Catch ex As Exception
 
-                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message.ToString
+                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message
                         If Not String.IsNullOrEmpty(sError) Then
                             AddLogMessage(sError, True)
                             sError = String.Empty
@@ -1299,7 +1298,7 @@ Public Class frmMain
             jJOBJ = JObject.Parse(sJSON)
         Catch ex As Exception
             If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then
-                sError = ex.Message.ToString
+                sError = ex.Message
             End If
             bError = True
         End Try
@@ -1343,7 +1342,7 @@ Public Class frmMain
                         End If
                     Catch ex As Exception
 
-                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message.ToString
+                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message
                         If Not String.IsNullOrEmpty(sError) Then
                             AddLogMessage(sError, True)
                             sError = String.Empty
@@ -1368,7 +1367,7 @@ Public Class frmMain
             jJOBJ = JObject.Parse(sJSON)
         Catch ex As Exception
             If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then
-                sError = ex.Message.ToString
+                sError = ex.Message
             End If
             bError = True
         End Try
@@ -1411,7 +1410,7 @@ Public Class frmMain
                         End If
                     Catch ex As Exception
 
-                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message.ToString
+                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message
                         If Not String.IsNullOrEmpty(sError) Then
                             AddLogMessage(sError, True)
                             sError = String.Empty
@@ -1435,7 +1434,7 @@ Public Class frmMain
             jJOBJ = JObject.Parse(sJSON)
         Catch ex As Exception
             If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then
-                sError = ex.Message.ToString
+                sError = ex.Message
             End If
             bError = True
         End Try
@@ -1478,7 +1477,7 @@ Public Class frmMain
                         End If
                     Catch ex As Exception
 
-                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message.ToString
+                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message
                         If Not String.IsNullOrEmpty(sError) Then
                             AddLogMessage(sError, True)
                             sError = String.Empty
@@ -1503,7 +1502,7 @@ Public Class frmMain
             jJOBJ = JObject.Parse(sJSON)
         Catch ex As Exception
             If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then
-                sError = ex.Message.ToString
+                sError = ex.Message
             End If
             bError = True
         End Try
@@ -1547,7 +1546,7 @@ Public Class frmMain
                         End If
                     Catch ex As Exception
 
-                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message.ToString
+                        If Not ex Is Nothing AndAlso Not ex.Message Is Nothing Then sError = ex.Message
                         If Not String.IsNullOrEmpty(sError) Then
                             AddLogMessage(sError, True)
                             sError = String.Empty
